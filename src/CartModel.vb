@@ -1,0 +1,3 @@
+Public Class CartModel
+
+End Class

@@ -1,0 +1,3 @@
+Public Class UserModel
+   
+End Class
