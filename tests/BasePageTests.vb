@@ -1,6 +1,7 @@
 ''' <summary>
 ''' BasePage's request lifecycle without a web server: the events a request raises, in their order.
 ''' </summary>
+<Collection("database")>
 Public Class BasePageTests
 
     Private Class InsertItemPage

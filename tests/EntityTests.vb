@@ -2,6 +2,7 @@
 ''' Insert, update, delete and select through the entities, each in a transaction that disconnect
 ''' rolls back, so the tables stay as they were.
 ''' </summary>
+<Collection("database")>
 Public Class EntityTests
 
     <Fact>

@@ -32,3 +32,27 @@ Module TestDb
     End Sub
 
 End Module
+
+''' <summary>
+''' Reads the test's App.config before any test starts System.Web: from then on, Mono's
+''' ConfigurationManager reads the web configuration instead, which holds neither setting.
+''' </summary>
+Public Class TestSettings
+
+    Public ReadOnly Site As String = System.Configuration.ConfigurationManager.AppSettings("site")
+
+    Public Sub New()
+        ' MySQLAccessor reads its connection string once, when the class is first used.
+        DBFactory.CreateDBAccessor()
+    End Sub
+
+End Class
+
+''' <summary>
+''' The tests that use the database or the site run in this collection, one at a time, after
+''' TestSettings has read the configuration.
+''' </summary>
+<CollectionDefinition("database")>
+Public Class DatabaseCollection
+    Implements ICollectionFixture(Of TestSettings)
+End Class

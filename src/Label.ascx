@@ -1,0 +1,2 @@
+<%@ Control AutoEventWireup="false" Inherits="Prilaro.Label" %>
+<asp:Label ID="lblText" runat="server" />
