@@ -147,10 +147,10 @@ Public Class DBNullable(Of T)
 
     Public Property ValueNull() As System.DBNull
         Set(ByVal value As System.DBNull)
-            valueNull_ = DBNull.Value
+            valueNull_ = value
         End Set
         Get
-            Return DBNull.Value
+            Return valueNull_
         End Get
     End Property
 

@@ -114,6 +114,11 @@ Public Class MySQLAccessor
 		For Each p As MySqlParameter In paramList
 			cmd.Parameters.Add(p)
 		Next
+		If params IsNot Nothing Then
+			For Each p As MySqlParameter In params
+				cmd.Parameters.Add(p)
+			Next
+		End If
 
 		Dim adapter As IDbDataAdapter = New MySqlDataAdapter()
 		adapter.SelectCommand = cmd

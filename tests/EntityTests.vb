@@ -59,6 +59,12 @@ Public Class EntityTests
             Assert.Equal("second", read.ItemName)
             Assert.Null(read.Price)
             Assert.Null(read.Version)
+
+            ' A PrimaryKey(False) property is set like any other column, not matched in WHERE.
+            Dim named As New NotKeyed.Item With {.DBAccessor = db, .Id = 9102, .ItemName = "third", .Price = 30}
+            Assert.Equal(1, named.ExecUpdate())
+            read.ExecSelect()
+            Assert.Equal("third", read.ItemName)
         Finally
             db.disconnect()
         End Try
@@ -79,5 +85,24 @@ Public Class EntityTests
             db.disconnect()
         End Try
     End Sub
+
+End Class
+
+Public Class NotKeyed
+
+    ''' <summary>
+    ''' Maps to table ITEM like entity.Item, with ItemName marked PrimaryKey(False).
+    ''' </summary>
+    Public Class Item
+        Inherits entity.Entity
+
+        <PrimaryKey(True)>
+        Public Property Id() As Long?
+
+        <PrimaryKey(False)>
+        Public Property ItemName() As String
+
+        Public Property Price() As Long?
+    End Class
 
 End Class

@@ -25,6 +25,12 @@ Public Class MySQLAccessorTests
     End Sub
 
     <Fact>
+    Public Sub DBNullableIsNullOnlyUntilAValueIsSet()
+        Assert.Equal(DBNull.Value, New DBNullable(Of Long)().ValueNull)
+        Assert.Null(New DBNullable(Of Long)(5).ValueNull)
+    End Sub
+
+    <Fact>
     Public Sub RollbackDiscardsCommitKeepsAndDisconnectClosesReaders()
         Dim db As DBAccessor = TestDb.Connect()
         Try

@@ -244,9 +244,8 @@ Public Class Entity
 
                 ' PKアノテーションがある場合は、[WHERE]に回すようにする。
                 Dim ann As Object() = prop.GetCustomAttributes(GetType(PrimaryKeyAttribute), True)
-                ' Any PrimaryKey attribute moves the property into WHERE here, without the IsPk
-                ' check that ExecDelete and ExecSelect make.
-                If ann IsNot Nothing AndAlso ann.Length > 0 Then
+                ' Only PrimaryKey(True) properties move into WHERE, as in ExecDelete and ExecSelect.
+                If ann IsNot Nothing AndAlso ann.Length > 0 AndAlso DirectCast(ann(0), PrimaryKeyAttribute).IsPk Then
                     wherePropList.Add(prop)
                     Continue For
                 End If
