@@ -191,9 +191,7 @@ Public Class Entity
         sql.Append(")")
 
         ' クエリ実行
-        Dim result As Integer = dbAccessor_.executeUpdate(sql.ToString())
-
-        Return result
+        Return dbAccessor_.executeUpdate(sql.ToString())
 
     End Function
 
@@ -302,9 +300,7 @@ Public Class Entity
         Next
 
         ' クエリ実行
-        Dim result As Integer = dbAccessor_.executeUpdate(sql.ToString())
-
-        Return result
+        Return dbAccessor_.executeUpdate(sql.ToString())
 
     End Function
 
@@ -369,9 +365,7 @@ Public Class Entity
         Next
 
         ' クエリ実行
-        Dim result As Integer = dbAccessor_.executeUpdate(sql.ToString())
-
-        Return result
+        Return dbAccessor_.executeUpdate(sql.ToString())
 
     End Function
 
@@ -419,8 +413,6 @@ Public Class Entity
                         wherePropList.Add(prop)
                     End If
                 End If
-
-                Dim value As Object = prop.GetGetMethod().Invoke(Me, New Object() {})
 
                 colName = ConvertPropToColumnName(prop.Name)
                 sql.Append("   " + comma + colName + NEW_LINE)
