@@ -58,7 +58,7 @@ Public Class Label
 
     Private Sub storeViewState(ByVal text As String)
         ' The entry is keyed by ClientID, so each instance on the page keeps its own text.
-        ViewState(Me.ClientID) = Me.mText
+        ViewState(Me.ClientID) = text
     End Sub
 
     Private Sub restoreViewState()
