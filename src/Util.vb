@@ -5,7 +5,7 @@ Public Class Util
 	''' </summary>
 	Public Shared Function convertTo(ByVal t As Type, ByVal value As Object) As Object
 		If t.Equals(GetType(Nullable(Of Byte))) Then
-			Return convertToNullablebyte(value)
+			Return convertToNullableByte(value)
 
 		ElseIf t.Equals(GetType(Nullable(Of Short))) Then
 			Return convertToNullableShort(value)
@@ -70,7 +70,7 @@ Public Class Util
 	''' DBNull or an out-of-range value like 300 throws, which gives Nothing. A value of Nothing
 	''' gives 0, not Nothing.
 	''' </summary>
-	Public Shared Function convertToNullablebyte(ByVal value As Object) As Byte?
+	Public Shared Function convertToNullableByte(ByVal value As Object) As Byte?
 		Try
 			Return CByte(value)
 		Catch ex As Exception
